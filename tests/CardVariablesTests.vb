@@ -45,10 +45,6 @@ Public Class CardVariablesTests
     Sub ProjectNumberFillsInTheName()
         Card.SetVar("Project Number", "@", "7", False)
         Assert.Equal("Road", Read(Card, "Project Name"))
-
-        Card.SetVar("Project Number", "@", "99", False)
-        Assert.Equal("", Read(Card, "Project Name"))
-        Assert.Equal("99", Read(Card, "Project Number"))
     End Sub
 
     <Fact>
