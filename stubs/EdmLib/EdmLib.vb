@@ -145,7 +145,7 @@ End Class
 Public Class EdmVault
     Implements IEdmVault5
 
-    Public ReadOnly AddIns As New List(Of EdmLoadedAddIn)
+    Private ReadOnly AddIns As New List(Of EdmLoadedAddIn)
     ''' <summary>Where the vault's message boxes are written.</summary>
     Public Output As IO.TextWriter = Console.Out
     Private ReadOnly Dictionaries As New Dictionary(Of String, EdmDictionary)
