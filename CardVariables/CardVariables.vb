@@ -28,7 +28,7 @@ Public Class CardVariables : Implements IEdmAddIn5
 
         Catch ex As COMException
             ' Into catch, you know, if we encounter an error so that we can handle the error. This is what should happen, not just the program bombing out. 
-            MsgBox("HRESULT = 0x" + ex.ErrorCode.ToString("X").ToString + ControlChars.CrLf + ex.Message)
+            MsgBox("HRESULT = 0x" + ex.ErrorCode.ToString("X") + ControlChars.CrLf + ex.Message)
 
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -129,7 +129,7 @@ Public Class CardVariables : Implements IEdmAddIn5
         Catch ex As COMException
 
             ' The HRESULT is shown in hexadecimal before the message text.
-            MsgBox("HRESULT = 0x" + ex.ErrorCode.ToString("X").ToString + ControlChars.CrLf + ex.Message)
+            MsgBox("HRESULT = 0x" + ex.ErrorCode.ToString("X") + ControlChars.CrLf + ex.Message)
 
         Catch ex As Exception
 
@@ -158,7 +158,7 @@ Public Class CardVariables : Implements IEdmAddIn5
 
         Catch ex As COMException
             ' Into catch, you know, if we encounter an error so that we can handle the error. This is what should happen, not just the program bombing out. 
-            MsgBox("HRESULT = 0x" + ex.ErrorCode.ToString("X").ToString + ControlChars.CrLf + ex.Message)
+            MsgBox("HRESULT = 0x" + ex.ErrorCode.ToString("X") + ControlChars.CrLf + ex.Message)
 
         Catch ex As Exception
             MsgBox(ex.Message)
