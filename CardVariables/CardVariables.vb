@@ -53,20 +53,20 @@ Public Class CardVariables : Implements IEdmAddIn5
                     Static Updating As Boolean = False
                     Dim v As IEdmEnumeratorVariable5 = poCmd.mpoExtra
                     Dim lst As IEdmStrLst5 = ppoData(0).mpoExtra
-                    Dim ConfgName As String
+                    Dim ConfigName As String
                     Dim Comment As String = poCmd.mbsComment
                     ' Variables are read and written under "@" when the saved configuration
                     ' list contains it. Otherwise the empty configuration name is used.
-                    If IsConfigInList(lst, "@") Then ConfgName = "@" Else ConfgName = ""
+                    If IsConfigInList(lst, "@") Then ConfigName = "@" Else ConfigName = ""
 
                     If Comment = "Project Name" Then
                         If Updating = True Then
                             Updating = False
                         Else
                             Dim projectName As String = ""
-                            v.GetVar("Project Name", ConfgName, projectName)
+                            v.GetVar("Project Name", ConfigName, projectName)
                             Dim projNum As String = ""
-                            v.GetVar("Project Number", ConfgName, projNum)
+                            v.GetVar("Project Number", ConfigName, projNum)
                             ' Going to update the Project Number using the Project and table. We're getting a dictionary object to access the "Projects" table. 
                             Dim projDict As IEdmDictionary5 = poCmd.mpoVault.GetDictionary("Projects", False)
                             Dim projNumVarCheck As String = ""
@@ -93,7 +93,7 @@ Public Class CardVariables : Implements IEdmAddIn5
                             ' set when nothing needs to change.
                             If projNumVarCheck <> projNum Then
                                 Updating = True
-                                v.SetVar("Project Number", ConfgName, projNumVarCheck, False)
+                                v.SetVar("Project Number", ConfigName, projNumVarCheck, False)
                             End If
 
                         End If
@@ -105,9 +105,9 @@ Public Class CardVariables : Implements IEdmAddIn5
                             Updating = False
                         Else
                             Dim projNumVar As String = ""
-                            v.GetVar("Project Number", ConfgName, projNumVar)
+                            v.GetVar("Project Number", ConfigName, projNumVar)
                             Dim projName As String = ""
-                            v.GetVar("Project Name", ConfgName, projName)
+                            v.GetVar("Project Name", ConfigName, projName)
                             Dim projDictNumCheck As IEdmDictionary5 = poCmd.mpoVault.GetDictionary("Projects", False)
                             Dim projNumCheck As String = ""
                             ' This is the reverse lookup. The number is used directly as the
@@ -118,7 +118,7 @@ Public Class CardVariables : Implements IEdmAddIn5
                             ' sets the name to "Bridge".
                             If projNumCheck <> projName Then
                                 Updating = True
-                                v.SetVar("Project Name", ConfgName, projNumCheck, False)
+                                v.SetVar("Project Name", ConfigName, projNumCheck, False)
                             End If
 
                         End If
