@@ -109,16 +109,16 @@ Public Class CardVariables : Implements IEdmAddIn5
                             Dim projName As String = ""
                             v.GetVar("Project Name", ConfigName, projName)
                             Dim projDictNumCheck As IEdmDictionary5 = poCmd.mpoVault.GetDictionary("Projects", False)
-                            Dim projNumCheck As String = ""
+                            Dim projNameCheck As String = ""
                             ' This is the reverse lookup. The number is used directly as the
                             ' key, and the name stored under it is read.
-                            projDictNumCheck.StringGetAt(projNumVar, projNumCheck)
+                            projDictNumCheck.StringGetAt(projNumVar, projNameCheck)
 
                             ' With the same example, a number of "1042" and a name of "Road"
                             ' sets the name to "Bridge".
-                            If projNumCheck <> projName Then
+                            If projNameCheck <> projName Then
                                 Updating = True
-                                v.SetVar("Project Name", ConfigName, projNumCheck, False)
+                                v.SetVar("Project Name", ConfigName, projNameCheck, False)
                             End If
 
                         End If
